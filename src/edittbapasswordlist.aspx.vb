@@ -90,8 +90,7 @@ Public Class passwords_Shared_edittbapasswordlist
 
     Protected Sub TimeBasedRadioList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimeBasedRadioList.SelectedIndexChanged
 
-        Dim att As String = TimeBasedRadioList.SelectedValue
-        Select Case att
+        Select Case TimeBasedRadioList.SelectedValue
 
             Case "Expires_Never"
                 TBA_Expires_In_Days.Enabled = False
@@ -133,7 +132,6 @@ Public Class passwords_Shared_edittbapasswordlist
     Protected Sub SaveButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveButton.Click
 
 
-        Dim att As String = TimeBasedRadioList.SelectedValue
         ' An empty string means access never expires, and Expires_Never passes it unchanged.
         Dim expiryDate As String = ""
         Dim perms As New DataTable
@@ -144,7 +142,7 @@ Public Class passwords_Shared_edittbapasswordlist
             perms = PasswordList.QueryPasswordListsACL(Session("PasswordListID"))
         End If
 
-        Select Case att
+        Select Case TimeBasedRadioList.SelectedValue
             Case "Expires_Never"
                 ' Nothing to get here
 
@@ -184,9 +182,8 @@ Public Class passwords_Shared_edittbapasswordlist
         perms = Nothing
 
         ' Close the Window
-        Dim script As String = "CloseAndRebind();"
         ' The fixed key "CloseWindow" means the script is registered only once per response.
-        ScriptManager.RegisterStartupScript(Page, Me.GetType(), "CloseWindow", script.ToString(), True)
+        ScriptManager.RegisterStartupScript(Page, Me.GetType(), "CloseWindow", "CloseAndRebind();", True)
 
     End Sub
 End Class
