@@ -70,7 +70,7 @@ Public Class passwords_Shared_edittbapasswordlist
         Dim data As New DataTable
         data = PasswordList.QueryPasswordLists(Session("PasswordListID"))
         If data.Rows.Count = 0 Then
-            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod().Name.ToString()
+            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod().Name
             ' With False the response is not ended, so the rest of Page_Load still runs after
             ' this.
             Response.Redirect("/error/recordnotfound.aspx", False)
